@@ -353,9 +353,9 @@ L16:
     Public Function Extraire_chemin(Fichier As String) As String
         Dim nom_fichier As String
         nom_fichier = Fichier
-        ' Keeps everything up to and including the last "\" or ":". "C:\a\b.txt" gives "C:\a\",
+        ' Keeps everything up to and including the last "\", "/" or ":". "C:\a\b.txt" gives "C:\a\",
         ' "D:f.txt" gives "D:", and a bare name gives "".
-        While nom_fichier <> "" And Right(nom_fichier, 1) <> "\" And Right(nom_fichier, 1) <> ":"
+        While nom_fichier <> "" And Right(nom_fichier, 1) <> "\" And Right(nom_fichier, 1) <> ":" And Right(nom_fichier, 1) <> "/"
             nom_fichier = Left(nom_fichier, Len(nom_fichier) - 1)
         End While
 
@@ -411,7 +411,7 @@ L16:
         nom_fichier = Fichier
         temp = ""
         ' Counterpart of Extraire_chemin: "C:\a\b.txt" gives "b.txt".
-        While nom_fichier <> "" And Right(nom_fichier, 1) <> "\" And Right(nom_fichier, 1) <> ":"
+        While nom_fichier <> "" And Right(nom_fichier, 1) <> "\" And Right(nom_fichier, 1) <> ":" And Right(nom_fichier, 1) <> "/"
             temp = Right(nom_fichier, 1) + temp
             nom_fichier = Left(nom_fichier, Len(nom_fichier) - 1)
         End While

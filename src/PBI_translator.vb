@@ -76,7 +76,7 @@ Public Sub Importer_TSV_vers_Excel()
             Type_objet_courant = Ligne_décomposée(2)
             ID_objet_courant = ID_objet_unique(Objet_courant, Groupe_courant, Type_objet_courant)
 
-            Importer_objet_vers_Excel(Ligne_décomposée, 0, Objet_courant, Groupe_courant, Type_objet_courant, ID_objet_courant)
+            Importer_objet_vers_Excel(Ligne_décomposée, Nombre_langues, Objet_courant, Groupe_courant, Type_objet_courant, ID_objet_courant)
         End If
     Next
 End Sub

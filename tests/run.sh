@@ -2,7 +2,7 @@
 # Builds everything, then runs the tests under Mono and Xvfb; closes with "N passed, N failed".
 set -uo pipefail
 cd "$(dirname "$0")/.."
-dotnet build ExceladdIns.slnx -nologo -v quiet || exit 1
+dotnet build ExceladdIns.slnx -nologo -v quiet -clp:ErrorsOnly || exit 1
 runner="$(dotnet nuget locals global-packages --list | sed 's/^[^:]*: *//')xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -parallel none | tee /tmp/xunit-out.txt
 status=${PIPESTATUS[0]}

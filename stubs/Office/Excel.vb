@@ -309,7 +309,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
             Set(value As Object)
                 For Each Position In Range.Positions()
-                    Range.Worksheet.Cell_at(Position.Item1, Position.Item2).ColorIndex = value
+                    Range.Worksheet.Cell_at(Position.Item1, Position.Item2).ColorIndex = CInt(value)
                 Next
             End Set
         End Property
@@ -490,6 +490,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Private Shared Function Column_of(Letters As String) As Integer
+            Column_of = 0
             For Each Letter As Char In Letters.ToUpperInvariant()
                 Column_of = Column_of * 26 + AscW(Letter) - AscW("A"c) + 1
             Next
