@@ -79,7 +79,8 @@ Module Google_translator
             ' Encodes the text so that spaces, "&" and accents do not break the query string.
             strInput = System.Web.HttpUtility.UrlEncode(strInput)
 
-            Dim url As String = "https://translate.google.com/m?hl=" + strFromSourceLanguage + "&sl=" _
+            ' The setting TRANSLATE_URL, when given, is the page's address in place of Google's.
+            Dim url As String = If(Environ("TRANSLATE_URL") <> "", Environ("TRANSLATE_URL"), "https://translate.google.com/m") + "?hl=" + strFromSourceLanguage + "&sl=" _
         + strFromSourceLanguage + "&tl=" + strToTargetLanguage + "&ie=UTF-8&prev=_m&q=" + strInput
 
             Dim XmlHttp As XMLHTTPRequest = CreateObject("MSXML2.ServerXMLHTTP")
