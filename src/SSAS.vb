@@ -6,7 +6,10 @@ Imports Excel_addIns.Fichiers
 Module SSAS
 
     Public Power_BI_file As String
-    Public Project_folder = "C:\Users\cytezo.velrenia\Documents\Disk-F\_DIM\Sujets divers\Power BI editor\"
+    ''' <summary>
+    ''' The setting PROJECT_FOLDER, when given, replaces the developer's folder below.
+    ''' </summary>
+    Public Project_folder = If(Environ("PROJECT_FOLDER") <> "", Environ("PROJECT_FOLDER"), "C:\Users\cytezo.velrenia\Documents\Disk-F\_DIM\Sujets divers\Power BI editor\")
     Public Tables_folder As String = Project_folder + "Tables ==========================\"
     ''' <summary>
     ''' Prefixes end with two spaces. Files_to_DAX strips them by length, so any change must match

@@ -110,7 +110,7 @@ Namespace Microsoft.AnalysisServices.Tabular
 
         Default Public ReadOnly Property Item(Name As String) As Measure
             Get
-                Return New Measure(Items.First(Function(m) m.Value(Of String)("name") = Name))
+                Return New Measure(Enumerable.First(Items, Function(m) m.Value(Of String)("name") = Name))
             End Get
         End Property
 
@@ -119,7 +119,7 @@ Namespace Microsoft.AnalysisServices.Tabular
         End Sub
 
         Public Sub Remove(Name As String)
-            Items.First(Function(m) m.Value(Of String)("name") = Name).Remove()
+            Enumerable.First(Items, Function(m) m.Value(Of String)("name") = Name).Remove()
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of Measure) Implements IEnumerable(Of Measure).GetEnumerator
