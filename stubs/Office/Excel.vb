@@ -87,25 +87,44 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property SplitColumn As Integer
     End Class
 
-    Public Class Workbooks
+    ''' <summary>Excel's collections: an item by its name or by its number from 1.</summary>
+    Public Class Named_items(Of T)
         Implements IEnumerable
+        Protected ReadOnly Items As New List(Of T)
+        Private ReadOnly Name_of As Func(Of T, String)
+
+        Friend Sub New(Name_of As Func(Of T, String))
+            Me.Name_of = Name_of
+        End Sub
+
+        Protected Function Find(Index As Object) As T
+            If TypeOf Index Is String Then Return Items.First(Function(i) String.Equals(Name_of(i), Index, StringComparison.OrdinalIgnoreCase))
+            Return Items(CInt(Index) - 1)
+        End Function
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Workbooks
+        Inherits Named_items(Of Workbook)
         Private ReadOnly Application As Application
-        Private ReadOnly Items As New List(Of Workbook)
 
         Friend Sub New(Application As Application)
+            MyBase.New(Function(w) w.Name)
             Me.Application = Application
         End Sub
 
         Default Public ReadOnly Property Item(Index As Object) As Workbook
             Get
-                If TypeOf Index Is String Then Return Items.First(Function(w) String.Equals(w.Name, Index, StringComparison.OrdinalIgnoreCase))
-                Return Items(CInt(Index) - 1)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
+                Return Find(Index)
             End Get
         End Property
 
@@ -118,10 +137,6 @@ Namespace Microsoft.Office.Interop.Excel
             Items.Add(Workbook)
             Workbook.Activate()
             Return Workbook
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
         End Function
     End Class
 
@@ -175,24 +190,17 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Sheets
-        Implements IEnumerable
+        Inherits Named_items(Of Worksheet)
         Private ReadOnly Workbook As Workbook
-        Private ReadOnly Items As New List(Of Worksheet)
 
         Friend Sub New(Workbook As Workbook)
+            MyBase.New(Function(s) s.Name)
             Me.Workbook = Workbook
         End Sub
 
         Default Public ReadOnly Property Item(Index As Object) As Object
             Get
-                If TypeOf Index Is String Then Return Items.First(Function(s) String.Equals(s.Name, Index, StringComparison.OrdinalIgnoreCase))
-                Return Items(CInt(Index) - 1)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
+                Return Find(Index)
             End Get
         End Property
 
@@ -202,10 +210,6 @@ Namespace Microsoft.Office.Interop.Excel
             Items.Add(Sheet)
             Sheet.Activate()
             Return Sheet
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
         End Function
     End Class
 
