@@ -153,11 +153,12 @@ Module Divers
         '          2008-06-28-15-36-09
 
         ' Sortie
-        Horodatage = Str(Now())
+        Horodatage = Format(Now(), "yyyy/MM/dd HH:mm:ss")
 
         ' Elimination des séparateurs
-        Mid(Horodatage, 3, 1) = "-"
-        Mid(Horodatage, 6, 1) = "-"
+        Mid(Horodatage, 5, 1) = "-"
+        Mid(Horodatage, 8, 1) = "-"
+        Mid(Horodatage, 11, 1) = "-"
         Mid(Horodatage, 14, 1) = "-"
         Mid(Horodatage, 17, 1) = "-"
 
@@ -323,6 +324,7 @@ Module Divers
 
         ' Libération de la variable de retour
 L0:     Fichier = Fichier_contrôle
+        Active_workbook.Application.DisplayAlerts = Comportement_temporaire_utilisateur
 
         Exit Function
 
@@ -536,8 +538,7 @@ L0:
         Extrait_feuille_cellule(Cellule_de_départ, Feuille, Cellule)
         Activer_feuille(Fichier, Feuille)
         Active_workbook.Application.DisplayAlerts = False
-        ' Row 65536 is the fixed end, so on sheets with more rows, rows below 65536 are kept.
-        Active_worksheet.Rows(Extrait_ligne(Cellule) & ":65536").Delete()
+        Active_worksheet.Rows(Extrait_ligne(Cellule) & ":" & Active_worksheet.Rows.Count).Delete()
         Active_workbook.Application.DisplayAlerts = True
 
     End Sub
@@ -773,6 +774,7 @@ L0:
         ' Objet : Raffraichir un TCD et gérer les erreurs potentielles
 
 
+        Dim Nouvel_essai As Boolean
         On Error GoTo L0
         ' The source is set before the cache refresh so that the refresh reads the new range.
         TCD.SourceData = Source_de_données
@@ -780,9 +782,10 @@ L0:
         Exit Sub
 
 L0:
-        ' Only this error code gets a second attempt. RefreshTable runs, then Resume re-executes
-        ' the statement that failed.
-        If Err.Number = -2147024809 Then
+        ' Only this error code gets a second attempt, and only one. RefreshTable runs, then
+        ' Resume re-executes the statement that failed.
+        If Err.Number = -2147024809 And Not Nouvel_essai Then
+            Nouvel_essai = True
             TCD.RefreshTable()
             Resume
         End If
@@ -827,7 +830,7 @@ L0:
 
     End Function
 
-    Public Sub Numéro_ligne_colonne(ByVal cellule As String, ByVal Numero_ligne As Long, ByVal Numero_colonne As Long)
+    Public Sub Numéro_ligne_colonne(ByVal cellule As String, ByRef Numero_ligne As Long, ByRef Numero_colonne As Long)
 
         ' Objet : Renvoyer le numéro de ligne et la colonne d'une cellule passée sous forme d'adresse
         ' En entrée : cellule : Chaine de caractères (par exemple, AB2)
@@ -841,10 +844,13 @@ L0:
         Feuille_temporaire = Classeur_temporaire.Worksheets.Add()
 
         ' Calculs
-        cellule = Trim(UCase(cellule))
-        Numero_colonne = Feuille_temporaire.Range(cellule).Column
-        Numero_ligne = Feuille_temporaire.Range(cellule).Row
-        Classeur_temporaire.Close(False)
+        Try
+            cellule = Trim(UCase(cellule))
+            Numero_colonne = Feuille_temporaire.Range(cellule).Column
+            Numero_ligne = Feuille_temporaire.Range(cellule).Row
+        Finally
+            Classeur_temporaire.Close(False)
+        End Try
 
     End Sub
 
@@ -864,8 +870,7 @@ L0:
 
         ' Recueil du nom de la feuille
         Extrait_feuille_cellule(Zone_scrutée, Feuille, cellule)
-        ' "A1:IV65536" is the whole 256-column by 65536-row grid.
-        If cellule = "" Then cellule = "A1:IV65536" ' Sans cellule spécifiée, toute la feuille est scrutée
+        If cellule = "" Then cellule = Active_worksheet.Cells.Address ' Sans cellule spécifiée, toute la feuille est scrutée
 
         ' Aucun nom de feuille n'est renseigné : la feuille active est employée
         Activer_feuille("", Feuille)
@@ -1003,8 +1008,7 @@ L0:
 
         Extrait_feuille_cellule(Cellule_de_départ, Feuille, Cellule)
         Activer_feuille(Fichier, Feuille)
-        ' Row 65536 is the fixed bottom limit.
-        Active_worksheet.Range(Cellule_de_départ & ":" & Extrait_colonne(Cellule) & "65536").Select()
+        Active_worksheet.Range(Cellule_de_départ & ":" & Extrait_colonne(Cellule) & Active_worksheet.Rows.Count).Select()
 
     End Sub
 
@@ -1477,7 +1481,7 @@ L0:     Return False
 
     End Sub
 
-    Public Sub Ajouter_au_tableau(ByVal Tableau As Object, ByVal Options As String, ParamArray Valeurs() As Object)
+    Public Sub Ajouter_au_tableau(ByRef Tableau As Object, ByVal Options As String, ParamArray Valeurs() As Object)
 
         ' Objet : Ajouter les valeurs à un tableau 2D (colonne, ligne)
         ' Entrée : 
@@ -1504,7 +1508,7 @@ L0:     Return False
 
         ' Ajouter
         ' Dimensionner le tableau s'il vient d'être initié, sinon ajouter une ligne
-        If TypeName(Tableau(0, UBound(Tableau, 2))) = "Empty" Then
+        If TypeName(Tableau(0, UBound(Tableau, 2))) = "Nothing" Then
             ' The array is laid out as (column, row) because ReDim Preserve can only grow the last
             ' dimension, so each new row adds to dimension 2. Values fill dimension 1 in the order
             ' given.
@@ -1530,20 +1534,19 @@ L0:     Return False
         '   Colonne_triée : colonne à trier
 
         ' Tri par sélection
-        Dim TempoRow, TempoMdF As String
+        Dim TempoRow As Object
 
         ' Début de Rows
         For Row0 As Integer = LBound(Tableau, 2) To UBound(Tableau, 2) - 1
             For Row As Integer = Row0 To UBound(Tableau, 2)
-                ' The sort is ascending on the chosen column, but only columns 0 and 1 are
-                ' exchanged. Any other column stays in place.
+                ' The sort is ascending on the chosen column, and every column of the two rows is
+                ' exchanged.
                 If Tableau(Colonne_triée, Row) < Tableau(Colonne_triée, Row0) Then
-                    TempoRow = Tableau(0, Row0)
-                    TempoMdF = Tableau(1, Row0)
-                    Tableau(0, Row0) = Tableau(0, Row)
-                    Tableau(1, Row0) = Tableau(1, Row)
-                    Tableau(0, Row) = TempoRow
-                    Tableau(1, Row) = TempoMdF
+                    For Colonne As Integer = LBound(Tableau, 1) To UBound(Tableau, 1)
+                        TempoRow = Tableau(Colonne, Row0)
+                        Tableau(Colonne, Row0) = Tableau(Colonne, Row)
+                        Tableau(Colonne, Row) = TempoRow
+                    Next
                 End If
             Next Row
         Next Row0
@@ -1578,7 +1581,7 @@ L0:     Return False
 
     End Sub
 
-    Public Sub Charger_tableau_2D_avec_liste(ByVal Tableau As Object, ByVal Liste As Object)
+    Public Sub Charger_tableau_2D_avec_liste(ByRef Tableau As Object, ByVal Liste As Object)
 
         ' Objet : Charger un tableau 2D (colonne, ligne) avec le contenu d'une liste multicolonne.
         ' Tableau : tableau de données
@@ -1722,7 +1725,7 @@ L0:     Return False
 
         If Objet Is Nothing Then
             Return Code_objet.Rien
-        ElseIf VarType(Objet) = Microsoft.VisualBasic.VariantType.Object Then
+        ElseIf Not TypeOf Objet Is Excel.Range Then
             Return Code_objet.Objet_graphique
         ElseIf Objet.Cells Is Nothing = False Then
             Return Code_objet.Zone

@@ -6,7 +6,7 @@ Module Fichiers
     ''' </summary>
     Private rep_precedent As String
 
-    Public Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Long) As Long
+    Public Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
 
     Public Function Répertoire_système_windows() As String
         Dim répertoire As String
@@ -89,10 +89,10 @@ L1:     MsgBox("Erreur en ouvrant le fichier : " + Chr(13) + UCase(Fichier) + Ch
     End Sub
 
     'parcours d'un répertoire et retourne les informations sur les fichiers
-    Public Sub Chercher_fichier(Fichier As String, Taille_du_fichier As String, Heure_du_fichier As String,
-                                Date_du_fichier As String, Répertoire As String, Type_du_fichier As String)
+    Public Sub Chercher_fichier(ByRef Fichier As String, ByRef Taille_du_fichier As String, ByRef Heure_du_fichier As String,
+                                ByRef Date_du_fichier As String, Répertoire As String, ByRef Type_du_fichier As String)
         Dim nom_complet As String
-        Dim temp As String
+        Dim temp As Date
 
         ' Passing "" resets the state, so the next call starts a fresh enumeration even for the
         ' same directory.
@@ -121,23 +121,24 @@ L1:
         ' "." and ".." are skipped by looping back for the next entry.
         If nom_complet <> "." And nom_complet <> ".." Then
             Fichier = Extraire_chemin(Répertoire) + nom_complet
-            If File_exist(Fichier) Then
+            If IO.File.Exists(Fichier) Then
                 temp = FileDateTime(Fichier)
-                Date_du_fichier = Format(temp, "dd/mm/yyyy")
-                Heure_du_fichier = Format(temp, "hh:nn")
+                Date_du_fichier = Format(temp, "dd/MM/yyyy")
+                Heure_du_fichier = Format(temp, "HH:mm")
                 Taille_du_fichier = Str(FileLen(Fichier))
-                ' Type is "R" for a directory and "F" for a file. The date is dd/mm/yyyy and the
-                ' time hh:nn.
+                ' Type is "R" for a directory and "F" for a file. The date is dd/MM/yyyy and the
+                ' time HH:mm.
                 If (GetAttr(Fichier) And vbDirectory) = vbDirectory Then
                     Type_du_fichier = "R"
                 Else
                     Type_du_fichier = "F"
                 End If
             ElseIf Dir_exist(Fichier) Then
-                temp = FileDateTime(Fichier)
-                Date_du_fichier = Format(temp, "dd/mm/yyyy")
-                Heure_du_fichier = Format(temp, "hh:nn")
-                Taille_du_fichier = Str(FileLen(Fichier))
+                ' FileDateTime and FileLen take files only.
+                temp = IO.Directory.GetLastWriteTime(Fichier)
+                Date_du_fichier = Format(temp, "dd/MM/yyyy")
+                Heure_du_fichier = Format(temp, "HH:mm")
+                Taille_du_fichier = Str(0)
                 Type_du_fichier = "R"
             Else
                 MsgBox("La fonction 'GetAttr' ne fonctionne pas avec le fichier" & Chr(10) & Fichier, vbExclamation, Active_workbook.Name)
@@ -221,7 +222,7 @@ L1:
     End Function
 
     ' gestion des fichiers au niveau système
-    Public Function Action_fichier(Action As String, Chaine1 As String, Chaine2 As String, Optional Options As String = "") As Integer
+    Public Function Action_fichier(Action As String, Chaine1 As String, ByRef Chaine2 As String, Optional Options As String = "") As Integer
         Dim Chaine_erreur As String, reponse As Integer
         Dim Chaine_temp As String
         Dim n_fichier As Integer
@@ -310,7 +311,7 @@ L1:
                 If File_exist(Chaine_temp) Then
                     n_fichier = FreeFile()
                     FileOpen(n_fichier, Chaine_temp, OpenMode.Binary)
-                    Input(n_fichier, Chaine2)
+                    Chaine2 = InputString(n_fichier, LOF(n_fichier))
                     FileClose(n_fichier)
                 End If
         End Select
@@ -323,6 +324,7 @@ L15:    Exit Function
 L16:
         ' Options containing "SANS_ERREUR" suppress the message and return 0.
         If InStr(Options, "SANS_ERREUR") > 0 Then
+            If n_fichier <> 0 Then FileClose(n_fichier)
             Action_fichier = 0
             Resume L15
         End If
@@ -332,6 +334,7 @@ L16:
         ' Cancel returns 0. Any other answer makes the bare Resume below run the failing statement
         ' again, so the user can remove the cause and retry.
         If reponse = 2 Then '(bouton 2 = Annuler)
+            If n_fichier <> 0 Then FileClose(n_fichier)
             Action_fichier = 0
             Resume L15
         End If
@@ -431,7 +434,7 @@ L16:
     End Function
 
     ' affecte un fichier texte à une variable, un textbox ou un rchtextbox
-    Public Function Fichier_vers_chaine(Fichier As String, Texte As Object,
+    Public Function Fichier_vers_chaine(Fichier As String, ByRef Texte As Object,
                                         Optional ByVal Sans_erreur As Boolean = False) As Integer
         Dim Chaine As String
         Chaine = ""
@@ -491,7 +494,7 @@ L3:     If Sans_erreur = False Then
     End Function
 
     ' sépare le chemin et le masque d'un fichier complet
-    Public Sub Sépare_chemin_masque(Chemin As String, Masque As String)
+    Public Sub Sépare_chemin_masque(ByRef Chemin As String, ByRef Masque As String)
         Masque = ""
         ' Chemin is cut in place to its directory part and Masque receives the rest: "C:\a\*.xls"
         ' gives "C:\a\" and "*.xls".
@@ -699,14 +702,14 @@ L0:
     ' retourne la date de last_modified_date d'un fichier
     Public Function Date_fichier(Fichier As String) As Date
         On Error Resume Next
-        Return CDate(Format(FileDateTime(Fichier), "dd/mm/yyyy"))
+        Return FileDateTime(Fichier).Date
     End Function
 
     ' retourne l'heure de last_modified_date d'un fichier
     Public Function Heure_fichier(Fichier As String) As Date
         On Error Resume Next
         If File_exist(Fichier) Then
-            Return CDate(Format(FileDateTime(Fichier), "hh:mm:ss"))
+            Return CDate(Format(FileDateTime(Fichier), "HH:mm:ss"))
         Else
             Return CDate("")
         End If
@@ -812,7 +815,7 @@ L0:
         a.Close()
         Exit Function
 L0:
-        If Not String.IsNullOrEmpty(a) Then a.Close()
+        If a IsNot Nothing Then a.Close()
 
         MsgBox("Impossible to save file :" & vbCrLf & vbCrLf & Fichier)
     End Function
@@ -844,7 +847,7 @@ L0:
         a.Close()
         Exit Function
 L0:
-        If Not String.IsNullOrEmpty(a) Then a.Close()
+        If a IsNot Nothing Then a.Close()
 
         MsgBox("Impossible to save file :" & vbCrLf & vbCrLf & Fichier)
     End Function

@@ -7,10 +7,10 @@ Module Piles
     Public Const Code_séparateur = 126
 
     ' rajoute ET enlève sur la droite de la pile (LIFO = Last In First Out)
-    Public Function Dépiler_LIFO(Pile As String) As String
+    Public Function Dépiler_LIFO(ByRef Pile As String) As String
 
-        ' commence par enlever le séparateur de fin
-        Pile = Left(Pile, Len(Pile) - 1)
+        ' commence par enlever le séparateur de fin ; une pile vide rend ""
+        If Pile <> "" Then Pile = Left(Pile, Len(Pile) - 1)
 
         Dépiler_LIFO = ""
 
@@ -31,12 +31,12 @@ Module Piles
     End Function
 
     ' ajoute Chaine et un séparateur dans Pile
-    Public Sub Empiler(Pile As String, Chaine As String)
+    Public Sub Empiler(ByRef Pile As String, Chaine As String)
         Pile = Pile + Chaine + Chr(Code_séparateur)
     End Sub
 
     ' rajoute ET enlève sur la gauche de la pile (FIFO = First In First Out)
-    Public Function Dépiler_FIFO(Pile As String) As String
+    Public Function Dépiler_FIFO(ByRef Pile As String) As String
         Dim Index As Long
 
         ' InStr is 1-based and returns 0 when absent. Example: "ab~cd~" returns "ab" and leaves
@@ -62,7 +62,7 @@ Module Piles
 
     ' efface de la pile Chaine (sans les séparateurs)
     ' se termine normalement si Chaine est trouvé dans Pile, sinon en retournant Faux
-    Public Function Enlever_dans_pile(Pile As String, Chaine As String) As Boolean
+    Public Function Enlever_dans_pile(ByRef Pile As String, Chaine As String) As Boolean
         Dim Pos_début, Pos_fin As Long
 
         Enlever_dans_pile = True
@@ -97,7 +97,7 @@ Module Piles
                     Pile = Mid(Pile, Pos_fin + 1)
                 Else
                     ' cas général, avec un séparateur avant et après
-                    Pile = Left(Pile, Pos_début - 1) + Mid(Pile, Pos_début + Len(Chaine) + 1)
+                    Pile = Left(Pile, Pos_début - 1) + Mid(Pile, Pos_fin + 1)
                 End If
             End Select
 
@@ -120,7 +120,7 @@ Module Piles
     End Function
 
     ' vide Pile
-    Public Sub Vider_pile(Pile As String)
+    Public Sub Vider_pile(ByRef Pile As String)
         Pile = ""
     End Sub
 

@@ -138,6 +138,11 @@ Namespace Microsoft.Office.Interop.Excel
             Workbook.Activate()
             Return Workbook
         End Function
+
+        Friend Sub Remove(Workbook As Workbook)
+            Items.Remove(Workbook)
+            If Application.ActiveWorkbook Is Workbook Then Application.ActiveWorkbook = Items.LastOrDefault()
+        End Sub
     End Class
 
     Public Class Workbook
@@ -184,8 +189,10 @@ Namespace Microsoft.Office.Interop.Excel
             Throw New NotSupportedException("The stand-in Excel saves no workbook.")
         End Sub
 
+        ''' <summary>Closes the workbook; the last one left open becomes active.</summary>
         Public Sub Close(Optional SaveChanges As Object = Nothing)
-            Throw New NotSupportedException("The stand-in Excel keeps its workbooks open.")
+            If CBool(If(SaveChanges, False)) Then Save()
+            Application.Workbooks.Remove(Me)
         End Sub
     End Class
 
