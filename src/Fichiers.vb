@@ -808,10 +808,12 @@ L0:
         On Error GoTo L0
 
 
-        Dim fso
-        fso = CreateObject("Scripting.FileSystemObject")
-        Dim a As Object = fso.CreateTextFile(Fichier, True, True)
-        a.Write(Chaine)
+        ' Scripting's text files are ANSI or UTF-16 only, so the UTF-8 text goes through a stream.
+        Dim a As Object = CreateObject("ADODB.Stream")
+        a.Charset = "utf-8"
+        a.Open()
+        a.WriteText(Chaine)
+        a.SaveToFile(Fichier, 2) ' 2 : remplace le fichier existant
         a.Close()
         Exit Function
 L0:

@@ -93,7 +93,10 @@ Public Class Model_tests
 
         Add_in.Click("B_Save_objects")
 
-        Dim Lines As String() = IO.File.ReadAllText(IO.Path.Combine(Add_in.Folder, "TE translations.tsv"), Text.Encoding.Unicode).Split({vbCrLf}, StringSplitOptions.None)
+        Dim Lines As String()
+        Using Reader As New IO.StreamReader(IO.Path.Combine(Add_in.Folder, "TE translations.tsv"), Text.Encoding.UTF8, False)
+            Lines = Reader.ReadToEnd().Split({vbCrLf}, StringSplitOptions.None)
+        End Using
         Assert.Equal("Type" & vbTab & "Table" & vbTab & "Name" & vbTab & "en-US" & vbTab & "fr-FR" & vbTab, Lines(0))
         Assert.StartsWith("Measure" & vbTab & "Sales" & vbTab & "Total" & vbTab & "Total sales" & vbTab & "Ventes totales" & vbTab, Lines(2))
     End Sub

@@ -95,7 +95,7 @@ Public Class Visuals_tests
 
         Add_in.Click("B_Save_labels")
 
-        Dim Lines As String() = IO.File.ReadAllText(IO.Path.Combine(Add_in.Folder, "TE visuals labels.tsv"), Text.Encoding.Unicode).Split({vbCrLf}, StringSplitOptions.None)
+        Dim Lines As String() = IO.File.ReadAllText(IO.Path.Combine(Add_in.Folder, "TE visuals labels.tsv"), Text.Encoding.UTF8).Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal("ID" & vbTab & "Page" & vbTab & "Label type" & vbTab & "Visual name" & vbTab & "en-US" & vbTab, Lines(0))
         Assert.Equal("ReportSection1 - Title - v1" & vbTab & "Sales" & vbTab & "barChart Title" & vbTab & "v1" & vbTab & "Sales by month" & vbTab, Lines(1))
         Assert.Equal(4, Lines.Length)

@@ -4,7 +4,7 @@
 Imports System.Runtime.InteropServices
 
 Namespace ADODB
-    ''' <summary>Reads a text file, decoded in Charset: "Unicode" (UTF-16 LE) unless set.</summary>
+    ''' <summary>Reads or writes a text file, in Charset: "Unicode" (UTF-16 LE) unless set.</summary>
     Public Class Stream
         Public Property Charset As String = "Unicode"
         Private Bytes As Byte()
@@ -21,6 +21,21 @@ Namespace ADODB
                 Return Reader.ReadToEnd()
             End Using
         End Function
+
+        ''' <summary>Appends the text in Charset, after its byte order mark when the stream is empty.</summary>
+        Public Sub WriteText(Data As String)
+            Dim Encoding As Text.Encoding = Text.Encoding.GetEncoding(Charset)
+            Bytes = If(Bytes, Encoding.GetPreamble()).Concat(Encoding.GetBytes(Data)).ToArray()
+        End Sub
+
+        ''' <summary>Options 2 replaces an existing file; 1, the default, refuses it.</summary>
+        Public Sub SaveToFile(FileName As String, Optional Options As Integer = 1)
+            If Options <> 2 AndAlso IO.File.Exists(FileName) Then Throw New IO.IOException("File already exists: " & FileName)
+            IO.File.WriteAllBytes(FileName, Bytes)
+        End Sub
+
+        Public Sub Close()
+        End Sub
     End Class
 End Namespace
 
