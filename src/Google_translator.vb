@@ -46,28 +46,31 @@ Module Google_translator
         'Initialisation d'Internet explorer
         Init_IE()
 
-        'Traduction ligne_par_ligne
-        Dim Plage_cell As Excel.Range = Globals.ThisAddIn.Application.Selection
-        Dim Cell As Excel.Range, C_s As String, Res As String
-        For Each Cell In Plage_cell.Cells
-            'Lecture du texte à traduire
-            C_s = Cell.Value()
-            ' Blank or whitespace-only cells send no request and are never shaded.
-            If Trim(C_s) <> "" Then
-                'Traduction google
-                Res = Traduction_Google(C_s, LCase(Langue_origine), LCase(Langue_destination))
-                'Analyse résultat
-                If Trim(Res) = "" Then
-                    ' The original text is kept and only marked.
-                    Cell.Interior.ColorIndex = Couleur.Rouge_leger
-                Else
-                    Cell.Value() = Res
+        Try
+            'Traduction ligne_par_ligne
+            Dim Plage_cell As Excel.Range = Globals.ThisAddIn.Application.Selection
+            Dim Cell As Excel.Range, C_s As String, Res As Object
+            For Each Cell In Plage_cell.Cells
+                'Lecture du texte à traduire
+                C_s = Cell.Value()
+                ' Blank or whitespace-only cells send no request and are never shaded.
+                If Trim(C_s) <> "" Then
+                    'Traduction google
+                    Res = Traduction_Google(C_s, LCase(Langue_origine), LCase(Langue_destination))
+                    'Analyse résultat
+                    If VarType(Res) = vbInteger OrElse Trim(Res) = "" Then
+                        ' No result, or -1 after a connection failure: the original text is kept and
+                        ' only marked.
+                        Cell.Interior.ColorIndex = Couleur.Rouge_leger
+                    Else
+                        Cell.Value() = Res
+                    End If
                 End If
-            End If
-        Next Cell
-
-        'Reset d'Internet explorer
-        Reset_IE()
+            Next Cell
+        Finally
+            'Reset d'Internet explorer
+            Reset_IE()
+        End Try
     End Sub
 
     '==================================================================================================
