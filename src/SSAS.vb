@@ -24,6 +24,10 @@ Module SSAS
     ''' Port of the local Analysis Services instance. Init connects to "localhost:" followed by it.
     ''' </summary>
     Public Port As String = "50895"
+    ''' <summary>
+    ''' The connection opened by the last Init; the next Init closes it first.
+    ''' </summary>
+    Private SSAS_server As Server
 
     ' accès au modèle BI
     Public Sub Test_SSAS()
@@ -35,7 +39,7 @@ Module SSAS
     End Sub
 
     Public Sub Init()
-        Dim SSAS_server As Server
+        If SSAS_server IsNot Nothing Then SSAS_server.Disconnect()
 
         SSAS_server = New Server
         SSAS_server.Connect("localhost:" + Port)
@@ -80,14 +84,14 @@ Module SSAS
 
                     ' crée un fichier-mesure selon qu'il y a ou non un dossier d'affichage
                     If m.DisplayFolder = "" Then
-                        Filename_measure = Directory_name & "\" & Measure_prefix & m.Name & ".dax"
+                        Filename_measure = Directory_name & "\" & Measure_prefix & Nom_de_fichier(m.Name) & ".dax"
                     Else
                         ' A display folder containing a backslash creates nested folders.
                         ' Files_to_DAX reads only one level below the table folder.
                         Directory.CreateDirectory(Directory_name + "\" + Display_folder_prefix + m.DisplayFolder)
                         ' Example: table "Sales", measure "Total" in display folder "KPI" gives T_
                         ' Sales\DF_  KPI\M_  Total.dax under Tables_folder.
-                        Filename_measure = Directory_name & "\" & Display_folder_prefix & m.DisplayFolder & "\" & Measure_prefix & m.Name & ".dax"
+                        Filename_measure = Directory_name & "\" & Display_folder_prefix & m.DisplayFolder & "\" & Measure_prefix & Nom_de_fichier(m.Name) & ".dax"
                     End If
 
                     ' écrit le contenu de la mesure dans le fichier
@@ -105,10 +109,10 @@ Module SSAS
 
                         ' crée un fichier-mesure selon qu'il y a ou non un dossier d'affichage
                         If cm.DisplayFolder = "" Then
-                            Filename_column = Directory_name & "\" & Calculated_column_prefix & c.Name & ".dax"
+                            Filename_column = Directory_name & "\" & Calculated_column_prefix & Nom_de_fichier(c.Name) & ".dax"
                         Else
                             Directory.CreateDirectory(Directory_name + "\" + Display_folder_prefix + cm.DisplayFolder)
-                            Filename_column = Directory_name & "\" & Display_folder_prefix & cm.DisplayFolder & "\" & Calculated_column_prefix & c.Name & ".dax"
+                            Filename_column = Directory_name & "\" & Display_folder_prefix & cm.DisplayFolder & "\" & Calculated_column_prefix & Nom_de_fichier(c.Name) & ".dax"
                         End If
 
                         ' écrit le contenu de la mesure dans le fichier
@@ -123,6 +127,11 @@ Module SSAS
         End If
 
     End Sub
+
+    ' un nom de mesure ou de colonne peut contenir des caractères interdits dans un nom de fichier (/ ? :)
+    Private Function Nom_de_fichier(Nom As String) As String
+        Return String.Join("_", Nom.Split(Path.GetInvalidFileNameChars()))
+    End Function
 
     Private Sub Update_measure(Table_name As String, Display_folder_name As String, Measure_name As String, Measure_expression As String)
         Dim Query_result As Boolean = False

@@ -65,6 +65,16 @@ Public Class SSAS_tests
     End Sub
 
     <Fact>
+    Public Sub DAX_to_files_writes_a_measure_whose_name_holds_a_slash()
+        IO.File.WriteAllText(Model_file, IO.File.ReadAllText(Model_file).Replace("""name"": ""Total""", """name"": ""Total / Count"""))
+
+        Excel_addIns.SSAS.Init()
+        Excel_addIns.SSAS.DAX_to_files()
+
+        Assert.Equal("SUM(Sales[Amount])", IO.File.ReadAllText(Tables_folder & "T_  Sales/DF_  Old/M_  Total _ Count.dax"))
+    End Sub
+
+    <Fact>
     Public Sub Test_with_no_model_to_connect_to_fails_and_changes_no_file()
         IO.File.Delete(Model_file)
         Write_measure("T_  Sales/M_  Total.dax", "1")

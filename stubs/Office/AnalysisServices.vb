@@ -16,6 +16,10 @@ Namespace Microsoft.AnalysisServices.Tabular
             End If
             Databases.AddRange(IO.Directory.GetFiles(Folder, "*.bim").OrderBy(Function(f) f).Select(Function(f) New Database(f)))
         End Sub
+
+        Public Sub Disconnect()
+            Databases.Clear()
+        End Sub
     End Class
 
     Public Class Database
