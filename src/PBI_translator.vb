@@ -333,7 +333,7 @@ Public Sub Créer_TSV_traduit()
         TSV = TSV & Ligne_active.Range(Col_Groupe & 1).Value & vbTab
         TSV = TSV & Ligne_active.Range(Col_Nom_objet & 1).Value & vbTab
 
-        For c = P1 To P2
+        For c = P1 To P2 - 1
             ' Offset from column A of the row, so c is the absolute column number.
             TSV = TSV & Ligne_active.Range("A1").Offset(0, c - 1).Value & vbTab
         Next
