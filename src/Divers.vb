@@ -1115,7 +1115,7 @@ L0:
         If InStr(Options_contrôle, "FILTRE_AUTO") > 0 Then Ajouter_filtre_automatique(Ligne_titre)
 
         ' Figer les volets
-        If InStr(Options_contrôle, "FIGER_VOLETS") > 0 Then Figet_volets("A" & (Ligne_titre + 1))
+        If InStr(Options_contrôle, "FIGER_VOLETS") > 0 Then Figer_volets("A" & (Ligne_titre + 1))
 
         ' Ajustage automatique
         If InStr(Options_contrôle, "AJUSTAGE_AUTO") > 0 Then Ajustage_automatique()
@@ -1126,7 +1126,7 @@ L0:
     End Sub
 
 
-    Public Sub Figet_volets(ByVal Cellule_de_départ As String)
+    Public Sub Figer_volets(ByVal Cellule_de_départ As String)
 
         ' Objet : figer les volets dans la cellule de départ
 

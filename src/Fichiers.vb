@@ -677,7 +677,7 @@ L0:
     End Function
 
     Public Function Nom_fichier_long(sShortName As String) As String
-        Dim Fichier As String, Pointeur As Integer, Reperoire As String = ""
+        Dim Fichier As String, Pointeur As Integer, Répertoire As String = ""
 
         ' The appended "\" makes the loop also process the last component.
         sShortName = sShortName + "\"
@@ -691,11 +691,11 @@ L0:
             Fichier = Dir(Left(sShortName, Pointeur - 1), FileAttribute.Hidden Or FileAttribute.System Or FileAttribute.Directory)
             ' Any component that is not found gives "".
             If Fichier = "" Then Return ""
-            Reperoire = Reperoire + "\" + Fichier
+            Répertoire = Répertoire + "\" + Fichier
             Pointeur = InStr(Pointeur + 1, sShortName, "\", CompareMethod.Binary)
         Loop
 
-        Return Left(sShortName, 2) + Reperoire
+        Return Left(sShortName, 2) + Répertoire
 
     End Function
 

@@ -46,7 +46,6 @@ End Sub
 Public Sub Importer_TSV_vers_Excel()
     Dim Chemin_TSV As String
     Dim ID_objet_courant As String, Groupe_courant As String, Type_objet_courant As String, Nom_objet_courant As String
-    Dim Objet_courant As String
     Dim Nombre_langues As Integer
     Dim Ligne_décomposée() As String
     Dim ligne_TSV() As String
@@ -71,12 +70,12 @@ Public Sub Importer_TSV_vers_Excel()
             ' Each data line needs at least three tab-separated fields, or the indexing below
             ' throws.
             Ligne_décomposée = Split(Ligne_TSV_courante, vbTab)
-            Groupe_courant = Ligne_décomposée(0)
-            Objet_courant = Ligne_décomposée(1)
-            Type_objet_courant = Ligne_décomposée(2)
-            ID_objet_courant = ID_objet_unique(Objet_courant, Groupe_courant, Type_objet_courant)
+            Type_objet_courant = Ligne_décomposée(0)
+            Groupe_courant = Ligne_décomposée(1)
+            Nom_objet_courant = Ligne_décomposée(2)
+            ID_objet_courant = ID_objet_unique(Groupe_courant, Type_objet_courant, Nom_objet_courant)
 
-            Importer_objet_vers_Excel(Ligne_décomposée, Nombre_langues, Objet_courant, Groupe_courant, Type_objet_courant, ID_objet_courant)
+            Importer_objet_vers_Excel(Ligne_décomposée, Nombre_langues, Groupe_courant, Type_objet_courant, Nom_objet_courant, ID_objet_courant)
         End If
     Next
 End Sub
@@ -215,16 +214,16 @@ Public Function Traduire_colonnes_sélectionnées(Colonne_cliquée As String, Op
     Dim Cellule_active As Range
     Dim Table_ligne_active As Long
     Dim Texte_traduit As Object
+    Dim Langue_source As String
     Dim Langue_cible As String
-    Dim Langue_détection As String
     Dim Cellule_source As String, Cellule_cible As String
     Dim decomp_source() As String
 
     Traduire_colonnes_sélectionnées = True
 
     'lance la traduction
-    Langue_cible = Active_worksheet.Range(Col_Texte_référence & C_Ligne_titre).Value
-    Langue_détection = Active_worksheet.Range(Colonne_cliquée & C_Ligne_titre).Value
+    Langue_source = Active_worksheet.Range(Col_Texte_référence & C_Ligne_titre).Value
+    Langue_cible = Active_worksheet.Range(Colonne_cliquée & C_Ligne_titre).Value
     With CType(Globals.ThisAddIn.Application.Selection, Range)
         For Each Cellule_active In .Cells
 
@@ -249,7 +248,7 @@ Public Function Traduire_colonnes_sélectionnées(Colonne_cliquée As String, Op
                             Else
                                 decomp_source = Split(Cellule_source, vbLf)
                                 Mettre_à_jour_statusbar("Translating " & Active_worksheet.Range(Col_Groupe & Table_ligne_active).Value & " : " & decomp_source(0))
-                                Texte_traduit = Traduction_Google(Cellule_source, Langue_cible, Langue_détection)
+                                Texte_traduit = Traduction_Google(Cellule_source, Langue_source, Langue_cible)
                                 ' An Integer result is how a connection failure is signalled; Exit
                                 ' For skips the remaining cells, but Reset_IE and the status bar
                                 ' reset below still run, and False stops the remaining columns.
@@ -364,14 +363,14 @@ End Sub
 ''' UTF-16. Only title texts of visuals not in "hidden" display mode are imported.
 ''' </summary>
 Public Sub Importer_layout_vers_Excel()
-    Dim Chemin_fichier_Excel As String
+    Dim Chemin_fichier_Power_BI As String
     Dim Chemin_répertoire_temporaire As String
     Dim content As String
     Dim Deserialized_content As Object
     Dim Configuration_objet As Object
     Dim Nom_section As String, Titre_section As String
     Dim Contenu_visuels As Object
-    Dim Nom_configuration As String
+    Dim Texte_configuration As String
     Dim Config_objet As Object
     Dim Config_visuel As Object
     Dim Nom_visuel As String
@@ -385,9 +384,9 @@ Public Sub Importer_layout_vers_Excel()
 
     Try
         'récupère le fichier pbix, le zip et l'extrait
-        Chemin_fichier_Excel = Active_worksheet.Range(Col_Texte_référence & C_Ligne_fichiers).Value
-        If Not File_exist(Chemin_fichier_Excel) Then
-            MsgBox("File doesn't exist :" + vbCrLf + vbCrLf + Chemin_fichier_Excel)
+        Chemin_fichier_Power_BI = Active_worksheet.Range(Col_Texte_référence & C_Ligne_fichiers).Value
+        If Not File_exist(Chemin_fichier_Power_BI) Then
+            MsgBox("File doesn't exist :" + vbCrLf + vbCrLf + Chemin_fichier_Power_BI)
             Exit Sub
         End If
 
@@ -396,7 +395,7 @@ Public Sub Importer_layout_vers_Excel()
 
         Chemin_répertoire_temporaire = Extraire_chemin(Active_workbook.FullName) & "Unzipped files"
         Créer_répertoire(Chemin_répertoire_temporaire)
-        Unzip_one_file(Chemin_fichier_Excel, "Report\Layout", Chemin_répertoire_temporaire & "\Layout")
+        Unzip_one_file(Chemin_fichier_Power_BI, "Report\Layout", Chemin_répertoire_temporaire & "\Layout")
 
         content = Lire_fichier_UTF16(Chemin_répertoire_temporaire & "\Layout")
         Ecrire_fichier_UTF16(Chemin_répertoire_temporaire & "\Layout.json", content)
@@ -413,11 +412,11 @@ Public Sub Importer_layout_vers_Excel()
 
             'parcourt chacun des visuels
             For Each Config_objet In Contenu_visuels
-                Nom_configuration = Config_objet("config")
-                Ecrire_fichier_UTF16(Chemin_répertoire_temporaire & "\Config.json", Nom_configuration)
+                Texte_configuration = Config_objet("config")
+                Ecrire_fichier_UTF16(Chemin_répertoire_temporaire & "\Config.json", Texte_configuration)
                 ' The "config" property is itself a JSON string, so it needs a second
                 ' deserialisation.
-                Config_visuel = JsonConvert.DeserializeObject(Nom_configuration)
+                Config_visuel = JsonConvert.DeserializeObject(Texte_configuration)
 
 
                 Nom_visuel = Config_visuel("name")

@@ -191,7 +191,7 @@ Module SSAS
     ' convertit les fichiers en DAX
     Public Sub Files_to_DAX()
         Dim Table_name As String
-        Dim DIsplay_folder_name As String
+        Dim Display_folder_name As String
         Dim Measure_name As String
         Dim Calculated_column_name As String
 
@@ -222,17 +222,17 @@ Module SSAS
                     Next
 
                     ' reboucle sur un dossier d'affichage éventuel
-                    For Each DIsplay_folder In Folder_table.GetDirectories
+                    For Each Display_folder In Folder_table.GetDirectories
 
                         ' si le dossier commence par 'Display_folder ', recherche des DAX dans ce dossier
-                        If DIsplay_folder.Name.ToString.StartsWith(Display_folder_prefix) Then
+                        If Display_folder.Name.ToString.StartsWith(Display_folder_prefix) Then
                             ' Example: "DF_  KPI" gives display folder "KPI".
-                            DIsplay_folder_name = DIsplay_folder.Name.Substring(Display_folder_prefix.Length)
+                            Display_folder_name = Display_folder.Name.Substring(Display_folder_prefix.Length)
 
-                            For Each Fichier In DIsplay_folder.GetFiles
+                            For Each Fichier In Display_folder.GetFiles
                                 If Fichier.Name.StartsWith(Measure_prefix) Then
                                     Measure_name = Fichier.Name.Substring(0, Fichier.Name.Length - 4).Substring(Measure_prefix.Length)
-                                    Call Update_measure(Table_name, DIsplay_folder_name, Measure_name, Lire_fichier_texte(Fichier.FullName))
+                                    Call Update_measure(Table_name, Display_folder_name, Measure_name, Lire_fichier_texte(Fichier.FullName))
                                 End If
                                 If Fichier.Name.StartsWith(Calculated_column_prefix) Then
                                     Calculated_column_name = Fichier.Name.Substring(0, Fichier.Name.Length - 4).Substring(Calculated_column_prefix.Length)
