@@ -726,7 +726,7 @@ L0:
         DisplayAlerts = Active_workbook.Application.DisplayAlerts
         ' An empty Fichier only shows the message; execution continues, and the lookup below then
         ' fails into L0.
-        If Trim(Fichier) = "" Then MsgBox("Le fichier ne peut être vide", 0, "Retirer filtre")
+        If Trim(Fichier) = "" Then MsgBox("Le fichier ne peut être vide", vbOKOnly, "Retirer filtre")
         Active_workbook.Application.DisplayAlerts = False
         ' Any failure, whether an unknown workbook or sheet or no active filter, skips to the
         ' restore, so nothing is reported.

@@ -333,7 +333,7 @@ L16:
                          vbExclamation + vbOKCancel + vbYesNo, Active_workbook.Name)
         ' Cancel returns 0. Any other answer makes the bare Resume below run the failing statement
         ' again, so the user can remove the cause and retry.
-        If reponse = 2 Then '(bouton 2 = Annuler)
+        If reponse = vbCancel Then
             If n_fichier <> 0 Then FileClose(n_fichier)
             Action_fichier = 0
             Resume L15

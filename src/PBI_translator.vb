@@ -51,14 +51,14 @@ Public Sub Importer_TSV_vers_Excel()
     Dim ligne_TSV() As String
     Dim Ligne_TSV_courante As String
 
-    Chemin_TSV = Active_worksheet.Range("E1").Value
+    Chemin_TSV = Active_worksheet.Range(Col_Texte_référence & C_Ligne_fichiers).Value
     If Not File_exist(Chemin_TSV) Then
         MsgBox("File doesn't exist :" + vbCrLf + vbCrLf + Chemin_TSV)
         Exit Sub
     End If
 
     Nombre_langues = Calcul_nombre_langues()
-    Sélectionner_cellules_non_vides(Active_workbook.FullName, "D" & C_Première_ligne)
+    Sélectionner_cellules_non_vides(Active_workbook.FullName, Col_Nom_objet & C_Première_ligne)
     ' Column D of existing rows goes grey; imported rows turn white or yellow again, so rows still
     ' grey afterwards were not in the file.
     CType(Globals.ThisAddIn.Application.Selection, Range).Cells.Columns(1).Interior.ColorIndex = Couleur.gris
@@ -116,10 +116,10 @@ Public Sub Importer_objet_vers_Excel(Ligne_décomposée() As String, Nombre_lang
     If ligne_active = 0 Then
         ' New objects go on the first empty row found from A5 and are marked light yellow;
         ' existing rows go back to white.
-        ligne_active = Première_cellule_vide(Active_workbook.FullName, "A" & C_Ligne_titre).Row
-        Active_worksheet.Range("D" & ligne_active).Interior.ColorIndex = Couleur.Jaune_leger
+        ligne_active = Première_cellule_vide(Active_workbook.FullName, Col_ID_objet & C_Ligne_titre).Row
+        Active_worksheet.Range(Col_Nom_objet & ligne_active).Interior.ColorIndex = Couleur.Jaune_leger
     Else
-        Active_worksheet.Range("D" & ligne_active).Interior.ColorIndex = Couleur.blanc
+        Active_worksheet.Range(Col_Nom_objet & ligne_active).Interior.ColorIndex = Couleur.blanc
     End If
     Active_worksheet.Range(Col_ID_objet & ligne_active).Value = ID_objet
     Active_worksheet.Range(Col_Groupe & ligne_active).Value = Groupe
@@ -339,7 +339,7 @@ Public Sub Créer_TSV_traduit()
         TSV = TSV & vbCrLf
     Next Ligne_active
 
-    Ecrire_fichier_UTF8(Extraire_chemin(Active_worksheet.Range("E" & C_Ligne_fichiers).Value) & "TE translations.tsv", TSV)
+    Ecrire_fichier_UTF8(Extraire_chemin(Active_worksheet.Range(Col_Texte_référence & C_Ligne_fichiers).Value) & "TE translations.tsv", TSV)
 
 End Sub
 
@@ -390,7 +390,7 @@ Public Sub Importer_layout_vers_Excel()
             Exit Sub
         End If
 
-        Sélectionner_cellules_non_vides(Active_workbook.FullName, "D" & C_Première_ligne)
+        Sélectionner_cellules_non_vides(Active_workbook.FullName, Col_Nom_objet & C_Première_ligne)
         CType(Globals.ThisAddIn.Application.Selection, Range).Cells.Columns(1).Interior.ColorIndex = Couleur.gris
 
         Chemin_répertoire_temporaire = Extraire_chemin(Active_workbook.FullName) & "Unzipped files"
@@ -538,7 +538,7 @@ Public Sub Créer_TSV_labels_visuels()
         TSV = TSV & vbCrLf
     Next Ligne_active
 
-    Ecrire_fichier_UTF8(Extraire_chemin(Active_worksheet.Range("E" & C_Ligne_fichiers).Value) & "TE visuals labels.tsv", TSV)
+    Ecrire_fichier_UTF8(Extraire_chemin(Active_worksheet.Range(Col_Texte_référence & C_Ligne_fichiers).Value) & "TE visuals labels.tsv", TSV)
 
 End Sub
 End Module
