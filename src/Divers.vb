@@ -549,7 +549,7 @@ L0:
 
         Sélectionner_cellules_non_vides(Fichier, Cellule_de_départ)
         ' Only contents are cleared; formats and the cell layout stay.
-        CType(Globals.ThisAddIn.Application.Selection, Excel.Range).ClearContents()
+        Active_selection.ClearContents()
 
     End Sub
 
@@ -558,7 +558,7 @@ L0:
         ' Objet : Supprimer le contenu des lignes non vides d'une feuille depuis la cellule spécifiée
 
         Sélectionner_lignes_non_vides(Fichier, Cellule_de_départ)
-        CType(Globals.ThisAddIn.Application.Selection, Excel.Range).ClearContents()
+        Active_selection.ClearContents()
 
     End Sub
 
@@ -569,7 +569,7 @@ L0:
         Sélectionner_cellules_non_vides(Fichier, Cellule_de_départ)
         Active_workbook.Application.DisplayAlerts = False
         ' Rows.Delete removes the entire rows crossing the selection, not only the selected cells.
-        CType(Globals.ThisAddIn.Application.Selection, Excel.Range).Rows.Delete()
+        Active_selection.Rows.Delete()
         Active_workbook.Application.DisplayAlerts = True
 
     End Sub
@@ -1024,7 +1024,7 @@ L0:
 
     Public Sub Vider_colonne(ByVal Fichier As String, ByVal Cellule_de_départ As String)
         Sélectionner_colonne(Fichier, Cellule_de_départ)
-        CType(Globals.ThisAddIn.Application.Selection, Excel.Range).ClearContents()
+        Active_selection.ClearContents()
     End Sub
 
     Public Function Nombre_pivotcaches()
@@ -1096,7 +1096,7 @@ L0:
         Active_worksheet.Rows(Ligne_titre & ":" & Ligne_titre).Select()
 
         ' Sélection : formatage
-        With CType(Globals.ThisAddIn.Application.Selection, Excel.Range)
+        With Active_selection
             ' Couleur values are palette indexes for ColorIndex, not RGB values.
             .Interior.ColorIndex = Couleur
             .HorizontalAlignment = XlHAlign.xlHAlignGeneral
@@ -1145,10 +1145,7 @@ L0:
         ' Sélection
         Active_worksheet.Rows(Ligne & ":" & Ligne).Select()
 
-        Dim Sélection As Excel.Range
-
-        Sélection = Globals.ThisAddIn.Application.Selection
-        With Sélection
+        With Active_selection
 
             ' Le filtre n'est posé que si la première cellule de la sélection est renseignée
             If .Range("A1").Value <> "" Then

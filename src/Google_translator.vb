@@ -48,9 +48,8 @@ Module Google_translator
 
         Try
             'Traduction ligne_par_ligne
-            Dim Plage_cell As Excel.Range = Globals.ThisAddIn.Application.Selection
             Dim Cell As Excel.Range, C_s As String, Res As Object
-            For Each Cell In Plage_cell.Cells
+            For Each Cell In Active_selection.Cells
                 'Lecture du texte à traduire
                 C_s = Cell.Value()
                 ' Blank or whitespace-only cells send no request and are never shaded.
@@ -109,9 +108,6 @@ Module Google_translator
             Next
 
         Catch ex As Exception
-            Dim Obj As Object = Nothing
-            Dim XmlHttp As XMLHTTPRequest = Nothing
-
             Traduction_Google = -1
         Finally
             ' Runs after every request, failed or not, so Excel stays responsive over a long

@@ -61,7 +61,7 @@ Public Sub Importer_TSV_vers_Excel()
     Sélectionner_cellules_non_vides(Active_workbook.FullName, Col_Nom_objet & C_Première_ligne)
     ' Column D of existing rows goes grey; imported rows turn white or yellow again, so rows still
     ' grey afterwards were not in the file.
-    CType(Globals.ThisAddIn.Application.Selection, Range).Cells.Columns(1).Interior.ColorIndex = Couleur.gris
+    Active_selection.Cells.Columns(1).Interior.ColorIndex = Couleur.gris
 
     'lecture de la première ligne (entête) du fichier TSV. Remplissage des premières lignes d'Excel
     ligne_TSV = Split(Lire_fichier_UTF8(Chemin_TSV), vbCrLf)
@@ -224,7 +224,7 @@ Public Function Traduire_colonnes_sélectionnées(Colonne_cliquée As String, Op
     'lance la traduction
     Langue_source = Active_worksheet.Range(Col_Texte_référence & C_Ligne_titre).Value
     Langue_cible = Active_worksheet.Range(Colonne_cliquée & C_Ligne_titre).Value
-    With CType(Globals.ThisAddIn.Application.Selection, Range)
+    With Active_selection
         For Each Cellule_active In .Cells
 
             'ne traduit pas plusieurs fois la même ligne. Ne commence pas la traduction si la ligne source est avant la 6e
@@ -325,9 +325,7 @@ Public Sub Créer_TSV_traduit()
     TSV = TSV & vbCrLf
 
     'copie tour à tour chaque ligne sélectionnée du tableau de traduction
-    Dim Plage As Range
-    Plage = CType(Globals.ThisAddIn.Application.Selection, Range)
-    For Each Ligne_active In Plage.Rows
+    For Each Ligne_active In Active_selection.Rows
         TSV = TSV & Ligne_active.Range(Col_Type_objet & 1).Value & vbTab
         TSV = TSV & Ligne_active.Range(Col_Groupe & 1).Value & vbTab
         TSV = TSV & Ligne_active.Range(Col_Nom_objet & 1).Value & vbTab
@@ -380,7 +378,6 @@ Public Sub Importer_layout_vers_Excel()
     Dim Visual_object As Object
     Dim Visual_property_title As Object
     Dim Visual_property_object As Object
-    Dim Label_value As Object
 
     Try
         'récupère le fichier pbix, le zip et l'extrait
@@ -391,7 +388,7 @@ Public Sub Importer_layout_vers_Excel()
         End If
 
         Sélectionner_cellules_non_vides(Active_workbook.FullName, Col_Nom_objet & C_Première_ligne)
-        CType(Globals.ThisAddIn.Application.Selection, Range).Cells.Columns(1).Interior.ColorIndex = Couleur.gris
+        Active_selection.Cells.Columns(1).Interior.ColorIndex = Couleur.gris
 
         Chemin_répertoire_temporaire = Extraire_chemin(Active_workbook.FullName) & "Unzipped files"
         Créer_répertoire(Chemin_répertoire_temporaire)
@@ -440,8 +437,7 @@ Public Sub Importer_layout_vers_Excel()
                                 For Each Visual_property_object In Visual_property_title
                                     ' Every entry in "title" adds or updates a row; entries
                                     ' without a text literal pass an empty string.
-                                    Label_value = Get_properties(Visual_property_object, "text")
-                                    Ajout_objet(Nom_section, Titre_section, Nom_visuel, Type_visuel, "Title", CStr(Label_value))
+                                    Ajout_objet(Nom_section, Titre_section, Nom_visuel, Type_visuel, "Title", Get_properties(Visual_property_object, "text"))
                                 Next
                             End If
                         End If
@@ -526,9 +522,7 @@ Public Sub Créer_TSV_labels_visuels()
     TSV = TSV & vbCrLf
 
     'copie tour à tour chaque ligne sélectionnée du tableau de traduction
-    Dim Plage As Range
-    Plage = CType(Globals.ThisAddIn.Application.Selection, Range)
-    For Each Ligne_active In Plage.Rows
+    For Each Ligne_active In Active_selection.Rows
         TSV = TSV & Ligne_active.Range(Col_ID_objet & 1).Value & vbTab
         TSV = TSV & Ligne_active.Range(Col_Groupe & 1).Value & vbTab
         TSV = TSV & Ligne_active.Range(Col_Type_objet & 1).Value & vbTab

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Web.UI
 Imports Microsoft.AnalysisServices.Tabular
 Imports Excel_addIns.Fichiers
 
@@ -44,7 +43,6 @@ Module SSAS
         SSAS_server = New Server
         SSAS_server.Connect("localhost:" + Port)
 
-        SSAS_model = New Model
         ' Only the first database on the instance is used.
         SSAS_model = SSAS_server.Databases(0).Model
     End Sub
@@ -201,7 +199,7 @@ Module SSAS
             For Each Folder_table In Folder_tables.GetDirectories
 
                 ' si le dossier commence par 'Table ', recherche des DAX dans ce dossier
-                If Folder_table.Name.ToString.StartsWith(Table_prefix) Then
+                If Folder_table.Name.StartsWith(Table_prefix) Then
                     ' Example: folder "T_  Sales" gives table "Sales".
                     Table_name = Folder_table.Name.Substring(Table_prefix.Length)
 
@@ -225,7 +223,7 @@ Module SSAS
                     For Each Display_folder In Folder_table.GetDirectories
 
                         ' si le dossier commence par 'Display_folder ', recherche des DAX dans ce dossier
-                        If Display_folder.Name.ToString.StartsWith(Display_folder_prefix) Then
+                        If Display_folder.Name.StartsWith(Display_folder_prefix) Then
                             ' Example: "DF_  KPI" gives display folder "KPI".
                             Display_folder_name = Display_folder.Name.Substring(Display_folder_prefix.Length)
 
